@@ -205,7 +205,7 @@ namespace LicenseReport
                 String signature = LogAnalyticsBuildSignature("POST\n" + Encoding.UTF8.GetByteCount(json).ToString() + "\napplication/json\n" + "x-ms-date:" + dateString + "\n/api/logs", workspaceKey);
                 String sharedKey = "SharedKey " + workspaceId + ":" + signature;
 
-                string url = "https://" + workspaceId + ".ods.opinsights.azure.com/api/logs?api-version=2016-04-01";
+                string url = (Environment.GetEnvironmentVariable("LOGANALYTICS_URL") ?? "https://" + workspaceId + ".ods.opinsights.azure.com") + "/api/logs?api-version=2016-04-01";
 
                 using (var client = new WebClient())
                 {
