@@ -7,8 +7,6 @@ using System.Threading.Tasks;
 using LicenseReport;
 using Xunit;
 
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 public class LogAnalyticsTests : IDisposable
 {
     private const string WorkspaceId = "workspace";
