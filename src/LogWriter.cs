@@ -24,7 +24,7 @@ public class LogWriter
         FileName = System.Reflection.Assembly.GetEntryAssembly()?.ManifestModule?.Name ?? (System.Environment.MachineName + ".xxx");
         FileName = FileName.Substring(0, FileName.Length - 4) + "_" + System.Environment.MachineName.ToUpper() + ".log";
 
-        try { FilePath = "D:\\home\\LogFiles\\"; } catch { FilePath = System.IO.Path.GetTempPath(); }
+        FilePath = Directory.Exists("D:\\home\\LogFiles\\") ? "D:\\home\\LogFiles\\" : System.IO.Path.GetTempPath();
 
         // Strips the trailing backslash, since every path below adds its own "\\" separator.
         int index = FilePath.LastIndexOf('\\');
@@ -37,7 +37,7 @@ public class LogWriter
         Verbose = false;
         FileName = _FileName;
 
-        try { FilePath = "D:\\home\\LogFiles\\"; } catch { FilePath = System.IO.Path.GetTempPath(); }
+        FilePath = Directory.Exists("D:\\home\\LogFiles\\") ? "D:\\home\\LogFiles\\" : System.IO.Path.GetTempPath();
 
         int index = FilePath.LastIndexOf('\\');
         FilePath = (index > -1) ? FilePath.Substring(0, index) : FilePath;
@@ -80,10 +80,11 @@ public class LogWriter
         logEntry += Message;
         string l = "";
 
+        _lockSlim.EnterWriteLock();
         try
         {
-            // Rollover runs outside the lock and swallows all errors, including a missing file on
-            // first write; only one ".old" backup is ever kept.
+            // Rollover swallows all errors, including a missing file on first write; only one
+            // ".old" backup is ever kept.
             FileInfo fi = new FileInfo(FilePath + "\\" + FileName);
             if (fi.Length > MaxFileSize)
             {
@@ -98,7 +99,6 @@ public class LogWriter
 
         // Any write failure is swallowed, so a failed entry is lost silently, but the lock is
         // always released.
-        _lockSlim.EnterWriteLock();
         try
         {
             using (StreamWriter sw = new StreamWriter(FilePath + "\\" + FileName, true))

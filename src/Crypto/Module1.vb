@@ -47,7 +47,7 @@ Module Module1
             AESCSP.Mode = CipherMode.ECB
 
             Dim DESEncrypter As ICryptoTransform = AESCSP.CreateEncryptor
-            Dim Buffer As Byte() = ASCIIEncoding.ASCII.GetBytes(E_Str)
+            Dim Buffer As Byte() = Encoding.UTF8.GetBytes(E_Str)
             sonuc = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
         Catch ex As Exception
@@ -75,7 +75,7 @@ Module Module1
 
             Dim DESEncrypter As ICryptoTransform = AESCSP.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(D_Str)
-            sonuc = ASCIIEncoding.ASCII.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            sonuc = Encoding.UTF8.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
         Catch ex As Exception
 
@@ -103,7 +103,7 @@ Module Module1
 
             Dim DESEncrypter As ICryptoTransform = AESCSP.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(D_Str)
-            sonuc = ASCIIEncoding.ASCII.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            sonuc = Encoding.UTF8.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
         Catch ex As Exception
 
@@ -126,7 +126,7 @@ Module Module1
             AESCSP.Mode = CipherMode.ECB
 
             Dim DESEncrypter As ICryptoTransform = AESCSP.CreateEncryptor
-            Dim Buffer As Byte() = ASCIIEncoding.ASCII.GetBytes(E_Str)
+            Dim Buffer As Byte() = Encoding.UTF8.GetBytes(E_Str)
             sonuc = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
         Catch ex As Exception

@@ -14,7 +14,7 @@ Public Class CryptoTests
             Dim ciphers As New List(Of String)
             For Each password In {False, True}
                 form.CheckBox1.Checked = password
-                For Each plain In {"Hello world", "Another secret text"}
+                For Each plain In {"Hello world", "Çok gizli şifre"}
                     Dim cipher = Click(form, form.Button1, plain)
                     Assert.NotEqual(plain, cipher)
                     Assert.Equal(plain, Click(form, form.Button2, cipher))

@@ -21,7 +21,10 @@ public class CryptoTests
         one.GenerateKeys();
         var other = new Crypto();
         other.GenerateKeys();
-        Assert.ThrowsAny<CryptographicException>(() => other.DecryptData(one.EncryptData("secret")));
+        // Mono's PKCS#1 v1.5 unpadding often lets a wrong key through, giving other text.
+        string result;
+        try { result = other.DecryptData(one.EncryptData("secret")); } catch (CryptographicException) { result = null; }
+        Assert.NotEqual("secret", result);
     }
 
     [Theory]
