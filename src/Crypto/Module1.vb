@@ -38,15 +38,15 @@ Module Module1
 
     Public Function E_String(ByVal E_Str As String) As String
 
-        Dim AESCSP As New TripleDESCryptoServiceProvider
+        Dim TripleDESCSP As New TripleDESCryptoServiceProvider
         Dim sonuc As String
         Dim MD5CSP As New MD5CryptoServiceProvider
 
         Try
-            AESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Africa disa!+_ppears in the Sahara Desert"))
-            AESCSP.Mode = CipherMode.ECB
+            TripleDESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Africa disa!+_ppears in the Sahara Desert"))
+            TripleDESCSP.Mode = CipherMode.ECB
 
-            Dim DESEncrypter As ICryptoTransform = AESCSP.CreateEncryptor
+            Dim DESEncrypter As ICryptoTransform = TripleDESCSP.CreateEncryptor
             Dim Buffer As Byte() = Encoding.UTF8.GetBytes(E_Str)
             sonuc = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
@@ -65,17 +65,17 @@ Module Module1
     Public Function D_String(ByVal D_Str As String) As String
 
         Dim sonuc As String
-        Dim AESCSP As New TripleDESCryptoServiceProvider
+        Dim TripleDESCSP As New TripleDESCryptoServiceProvider
         Dim MD5CSP As New MD5CryptoServiceProvider
 
         Try
-            AESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Africa disa!+_ppears in the Sahara Desert"))
-            AESCSP.Mode = CipherMode.ECB
+            TripleDESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Africa disa!+_ppears in the Sahara Desert"))
+            TripleDESCSP.Mode = CipherMode.ECB
 
 
-            Dim DESEncrypter As ICryptoTransform = AESCSP.CreateDecryptor
+            Dim DESDecrypter As ICryptoTransform = TripleDESCSP.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(D_Str)
-            sonuc = Encoding.UTF8.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            sonuc = Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
         Catch ex As Exception
 
@@ -93,17 +93,17 @@ Module Module1
     Public Function D_PWString(ByVal D_Str As String) As String
 
         Dim sonuc As String
-        Dim AESCSP As New TripleDESCryptoServiceProvider
+        Dim TripleDESCSP As New TripleDESCryptoServiceProvider
         Dim MD5CSP As New MD5CryptoServiceProvider
 
         Try
-            AESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Afr*.//[]ica disa!+_ppears in the Sahara Desert"))
-            AESCSP.Mode = CipherMode.ECB
+            TripleDESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Afr*.//[]ica disa!+_ppears in the Sahara Desert"))
+            TripleDESCSP.Mode = CipherMode.ECB
 
 
-            Dim DESEncrypter As ICryptoTransform = AESCSP.CreateDecryptor
+            Dim DESDecrypter As ICryptoTransform = TripleDESCSP.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(D_Str)
-            sonuc = Encoding.UTF8.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            sonuc = Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
         Catch ex As Exception
 
@@ -117,15 +117,15 @@ Module Module1
 
     Public Function E_PWString(ByVal E_Str As String) As String
 
-        Dim AESCSP As New TripleDESCryptoServiceProvider
+        Dim TripleDESCSP As New TripleDESCryptoServiceProvider
         Dim sonuc As String
         Dim MD5CSP As New MD5CryptoServiceProvider
 
         Try
-            AESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Afr*.//[]ica disa!+_ppears in the Sahara Desert"))
-            AESCSP.Mode = CipherMode.ECB
+            TripleDESCSP.Key = MD5CSP.ComputeHash(ASCIIEncoding.ASCII.GetBytes("The1278 rain%$)^ in Afr*.//[]ica disa!+_ppears in the Sahara Desert"))
+            TripleDESCSP.Mode = CipherMode.ECB
 
-            Dim DESEncrypter As ICryptoTransform = AESCSP.CreateEncryptor
+            Dim DESEncrypter As ICryptoTransform = TripleDESCSP.CreateEncryptor
             Dim Buffer As Byte() = Encoding.UTF8.GetBytes(E_Str)
             sonuc = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
