@@ -78,7 +78,7 @@ public class LogWriter
         string logEntry = System.DateTime.Now.ToString("yyyy.MM.dd-HH:mm:ss:fff").PadRight(24);
         logEntry += Category.PadRight(13);
         logEntry += Message;
-        string l = "";
+        string indent = "";
 
         _lockSlim.EnterWriteLock();
         try
@@ -103,10 +103,10 @@ public class LogWriter
         {
             using (StreamWriter sw = new StreamWriter(FilePath + "\\" + FileName, true))
             {
-                foreach (string m in logEntry.Split('\n'))
+                foreach (string line in logEntry.Split('\n'))
                 {
-                    sw.WriteLine(l + m);
-                    l = "".PadRight(37);
+                    sw.WriteLine(indent + line);
+                    indent = "".PadRight(37);
                 }
 
                 if (Verbose)
