@@ -5,7 +5,6 @@ using System.Net;
 using System.Security.Cryptography;
 using System.Text;
 using System.Threading.Tasks;
-using static Crypto;
 
 public class Crypto
 {
@@ -58,7 +57,7 @@ public class Crypto
     {
         RSACryptoServiceProvider RSA = new RSACryptoServiceProvider();
         RSA.FromXmlString(DecodeFrom64(PublicKey));
-        return EncodeTo64(RSA.Encrypt(UnicodeEncoding.ASCII.GetBytes(data), false));
+        return EncodeTo64(RSA.Encrypt(Encoding.ASCII.GetBytes(data), false));
     }
 
     public string DecryptData(string data)
@@ -76,13 +75,13 @@ public class Crypto
 
     private static string EncodeTo64(string toEncode)
     {
-        return Convert.ToBase64String(UnicodeEncoding.ASCII.GetBytes(toEncode));
+        return Convert.ToBase64String(Encoding.ASCII.GetBytes(toEncode));
     }
 
     private static string DecodeFrom64(string encodedData)
     {
         var encodedDataAsBytes = Convert.FromBase64String(encodedData);
-        return UnicodeEncoding.ASCII.GetString(encodedDataAsBytes);
+        return Encoding.ASCII.GetString(encodedDataAsBytes);
     }
 
     private static byte[] DecodeFrom64ToByteArray(string encodedData)
@@ -158,8 +157,7 @@ namespace LicenseReport
             var sb = new StringBuilder();
             using (var hash = SHA256.Create())
             {
-                Encoding enc = Encoding.UTF8;
-                byte[] result = hash.ComputeHash(enc.GetBytes(input));
+                byte[] result = hash.ComputeHash(Encoding.UTF8.GetBytes(input));
 
                 foreach (byte b in result)
                     sb.Append(b.ToString("x2"));
@@ -239,9 +237,8 @@ namespace LicenseReport
 
         private static string LogAnalyticsBuildSignature(string message, string secret)
         {
-            var encoding = new System.Text.UTF8Encoding();
             byte[] keyByte = Convert.FromBase64String(secret);
-            byte[] messageBytes = encoding.GetBytes(message);
+            byte[] messageBytes = Encoding.UTF8.GetBytes(message);
             using (var hmacsha256 = new HMACSHA256(keyByte))
             {
                 byte[] hash = hmacsha256.ComputeHash(messageBytes);
